@@ -155,10 +155,6 @@ Public Class frmMain
                     AddRALMERIXRow(excelReader)             ' Главная таблица МЗС
                     ' AddRALMERIXRow runs first because it raises cRALMERIX and resets the child counters.
                     ' The child rows below take that cRALMERIX as CODELMSZ.
-                    AddKMSZRow(excelReader)             ' Таблица категорий
-                    AddFinanceRow(excelReader)          ' Таблица кофинансирования
-                    AddOKTMORow(excelReader)            ' Таблица территорий (ОКТМО)
-                    AddNPARow(excelReader)              ' Таблица оснований
 
                     '3.2 Добавим во временные таблицы
                     ReDim Preserve arrKMSZ(cKMSZ)
@@ -171,6 +167,10 @@ Public Class frmMain
                     arrOKTMO(cOKTMO) = excelReader.GetValue(13)
                     ReDim Preserve arrNPA(cNPA)
                     arrNPA(cNPA) = excelReader.GetValue(14)
+                    AddKMSZRow(excelReader)             ' Таблица категорий
+                    AddFinanceRow(excelReader)          ' Таблица кофинансирования
+                    AddOKTMORow(excelReader)            ' Таблица территорий (ОКТМО)
+                    AddNPARow(excelReader)              ' Таблица оснований
 
                 Else    'Исправления в Журнал вроде пустой строки'
                     'Добавление Дополнительных категорий МСЗ  '9
