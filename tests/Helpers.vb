@@ -35,8 +35,8 @@ Module Helpers
     End Function
 
     ''' <summary>
-    ''' Writes a small .xlsx workbook: one sheet, each filled cell as text. Row r of the sheet is
-    ''' rows(r - 1); Nothing or "" leaves a cell empty.
+    ''' Writes a small .xlsx workbook: one sheet, each filled cell as text, or as a number where
+    ''' its text starts with "#". Row r of the sheet is rows(r - 1); Nothing or "" leaves it empty.
     ''' </summary>
     Sub SaveXlsx(ByVal path As String, ByVal sheetName As String, ByVal rows As String()())
         Const Main As String = "http://schemas.openxmlformats.org/spreadsheetml/2006/main"
@@ -48,7 +48,11 @@ Module Helpers
             For c As Integer = 0 To rows(r).Length - 1
                 If Len(rows(r)(c)) > 0 Then
                     Dim ref As String = If(c >= 26, ChrW(64 + c \ 26), "") & ChrW(65 + c Mod 26) & (r + 1)
-                    sheet.Append("<c r=""" & ref & """ t=""inlineStr""><is><t>" & System.Security.SecurityElement.Escape(rows(r)(c)) & "</t></is></c>")
+                    If rows(r)(c).StartsWith("#") Then
+                        sheet.Append("<c r=""" & ref & """><v>" & rows(r)(c).Substring(1) & "</v></c>")
+                    Else
+                        sheet.Append("<c r=""" & ref & """ t=""inlineStr""><is><t>" & System.Security.SecurityElement.Escape(rows(r)(c)) & "</t></is></c>")
+                    End If
                 End If
             Next
             sheet.Append("</row>")

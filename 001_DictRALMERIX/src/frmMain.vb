@@ -388,8 +388,8 @@ Public Class frmMain
         drRow = tblKMSZ.NewRow
         Dim KMSZAdd As DataRow = tblKMSZs.NewRow
         Dim codeKMSZ As String
-        ' GetString is used here, while the other methods use GetValue.
-        codeKMSZ = str4Normal(strDelvbLf(excelReader.GetString(9)), 8)
+        ' GetValue, as in the other methods: a code typed as a number comes as a Double.
+        codeKMSZ = str4Normal(strDelvbLf(excelReader.GetValue(9)), 8)
         drRow(0) = cRALMERIX                    ' 1 - Код ссылка на строку'
         drRow(2) = cKMSZ + 1                ' 6 - Код категории'
         drRow(3) = strDelvbLf(excelReader.GetString(8))   ' 7 - Категория МСЗ'

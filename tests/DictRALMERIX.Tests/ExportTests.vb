@@ -58,11 +58,11 @@ Public Class ExportTests
     End Sub
 
     <Fact>
-    Public Sub ContinuationRowsAddOnlyNewCodesAndCategoryCodesKeepTheirGuid()
+    Public Sub ContinuationRowsAddOnlyNewCodesAndCategoryCodesKeepTheirGuidEvenAsNumbers()
         Export("Реестр МСЗ", Numbering, Measure("Мера 1", "0101"),
                Continuation("0202", "2", "87654321", "16-п"),
                Continuation("0101", "1", "12345678", "15-п"),
-               Measure("Мера 2", "0101"))
+               Measure("Мера 2", "#101"))
 
         Dim found = Measures()
         For Each name In {"localCategory", "fundingSource", "codeOKTMO", "NPA"}
