@@ -1,4 +1,7 @@
-''' <summary>Job 4: the start, with only the export button shown.</summary>
+''' <summary>
+''' Jobs 1 and 4: the start through the program's own entry point (My.Application's Sub Main), with
+''' only the export button shown. This file is compiled into both test projects.
+''' </summary>
 Public Class StartTests
     <Fact>
     Public Sub StartShowsMainFormWithOnlyExportButtonAndEndsWhenItCloses()
@@ -17,7 +20,8 @@ Public Class StartTests
             GetType(frmMain).Assembly.EntryPoint.Invoke(Nothing, {New String() {}})
         End Using
 
-        Assert.Equal({"EGISSO FaktNazn", "0150", "001", "Экспортировать в XML"}, texts)
+        Dim title As String = If(GetType(frmMain).Assembly.GetName().Name = "DictRALMERIX", "EGISSO RALMERIX", "EGISSO FaktNazn")
+        Assert.Equal({title, "0150", "001", "Экспортировать в XML"}, texts)
         Assert.Equal({"btnExport"}, buttons)
         Assert.True(shown.IsDisposed)
     End Sub
