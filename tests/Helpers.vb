@@ -15,6 +15,21 @@ Module Helpers
     End Function
 
     ''' <summary>
+    ''' Runs the loaded form's export on a new workbook, in a new current folder, with organisation
+    ''' 77 and package 5; returns the texts of the message boxes it showed.
+    ''' </summary>
+    Function Export(ByVal sheetName As String, ParamArray rows As String()()) As List(Of String)
+        Dim path As String = IO.Path.Combine(EnterNewFolder(), "book.xlsx")
+        SaveXlsx(path, sheetName, rows)
+        Using form As New frmMain()
+            CallHidden(form, "OnLoad", EventArgs.Empty)
+            form.Controls("txtCodeOrg").Text = "77"
+            form.Controls("txtPackage").Text = "5"
+            Return ClosingMessages(Sub() CallHidden(form, "Export2XML", path))
+        End Using
+    End Function
+
+    ''' <summary>
     ''' Runs action while a timer closes every modal window that it opens, and returns the texts of
     ''' its message boxes (Mono's message box keeps its text in the field msgbox_text).
     ''' </summary>

@@ -15,18 +15,6 @@ Public Class ExportTests
         Return {"", "", "", "", "", "", "", "", "Категория " & categoryCode, categoryCode, funding, "50", "", oktmo, npa, "2019-12-02", "Решение", "Дума", ""}
     End Function
 
-    ''' <summary>Runs the form's export on a new workbook, with organisation 77 and package 5.</summary>
-    Private Shared Function Export(ByVal sheetName As String, ParamArray rows As String()()) As List(Of String)
-        Dim folder As String = EnterNewFolder()
-        SaveXlsx(IO.Path.Combine(folder, "register.xlsx"), sheetName, rows)
-        Using form As New frmMain()
-            CallHidden(form, "OnLoad", EventArgs.Empty)
-            form.Controls("txtCodeOrg").Text = "77"
-            form.Controls("txtPackage").Text = "5"
-            Return ClosingMessages(Sub() CallHidden(form, "Export2XML", IO.Path.Combine(folder, "register.xlsx")))
-        End Using
-    End Function
-
     Private Shared Function Measures() As List(Of XElement)
         Return XDocument.Load(CurDir() & "/XML/0077_10.05.I_005.xml").Descendants(Pac + "localMSZ").ToList()
     End Function

@@ -27,16 +27,6 @@ Public Class ExportTests
         Return row
     End Function
 
-    Private Shared Function Export(ByVal sheetName As String, ParamArray rows As String()()) As List(Of String)
-        Dim folder As String = EnterNewFolder()
-        SaveXlsx(IO.Path.Combine(folder, "facts.xlsx"), sheetName, rows)
-        Using form As New frmMain()
-            form.Controls("txtCodeOrg").Text = "77"
-            form.Controls("txtPackage").Text = "5"
-            Return ClosingMessages(Sub() CallHidden(form, "Export2XML", IO.Path.Combine(folder, "facts.xlsx")))
-        End Using
-    End Function
-
     Private Shared ReadOnly Smev As XNamespace = "urn://x-artefacts-smev-gov-ru/supplementary/commons/1.0.1"
     Private Shared ReadOnly Prsn As XNamespace = "urn://egisso-ru/types/prsn-info/1.0.1"
     Private Shared ReadOnly Af As XNamespace = "urn://egisso-ru/types/assignment-fact/1.0.1"
