@@ -370,7 +370,7 @@ Public Class frmMain
                     myXml.WriteEndElement()
                     ' measuryCode takes precedence over OKEICode. If both are empty, neither is
                     ' written.
-                    If excelReader.GetValue(FirstCol + 40) <> "" Then
+                    If CStr(excelReader.GetValue(FirstCol + 40)) <> "" Then
 
                         myXml.WriteStartElement("af:measuryCode")
                         myXml.WriteString(excelReader.GetValue(FirstCol + 40))
@@ -387,16 +387,16 @@ Public Class frmMain
                     XMLWriteElement(myXml, "af:comment", excelReader.GetValue(FirstCol + 43))
 
                     myXml.WriteEndElement()
-                ElseIf excelReader.GetValue(FirstCol + 44) <> "" Then
+                ElseIf CStr(excelReader.GetValue(FirstCol + 44)) <> "" Then
                     myXml.WriteStartElement("af:exemptionForm")
                     myXml.WriteStartElement("af:amount")
                     myXml.WriteString(excelReader.GetValue(FirstCol + 44))
                     myXml.WriteEndElement()
-                    If excelReader.GetValue(FirstCol + 45) <> "" Then
+                    If CStr(excelReader.GetValue(FirstCol + 45)) <> "" Then
                         myXml.WriteStartElement("af:measuryCode")
                         myXml.WriteString(excelReader.GetValue(FirstCol + 45))
                         myXml.WriteEndElement()
-                    ElseIf excelReader.GetValue(FirstCol + 46) <> "" Then
+                    ElseIf CStr(excelReader.GetValue(FirstCol + 46)) <> "" Then
                         myXml.WriteStartElement("af:OKEICode")
                         myXml.WriteString(excelReader.GetValue(FirstCol + 46))
                         myXml.WriteEndElement()
@@ -411,16 +411,16 @@ Public Class frmMain
                     XMLWriteElement(myXml, "af:comment", excelReader.GetValue(FirstCol + 48))
 
                     myXml.WriteEndElement()
-                ElseIf excelReader.GetValue(FirstCol + 49) <> "" Then
+                ElseIf CStr(excelReader.GetValue(FirstCol + 49)) <> "" Then
                     myXml.WriteStartElement("af:serviceForm")
                     myXml.WriteStartElement("af:amount")
                     myXml.WriteString(excelReader.GetValue(FirstCol + 49))
                     myXml.WriteEndElement()
-                    If excelReader.GetValue(FirstCol + 50) <> "" Then
+                    If CStr(excelReader.GetValue(FirstCol + 50)) <> "" Then
                         myXml.WriteStartElement("af:measuryCode")
                         myXml.WriteString(excelReader.GetValue(FirstCol + 50))
                         myXml.WriteEndElement()
-                    ElseIf excelReader.GetValue(FirstCol + 51) <> "" Then
+                    ElseIf CStr(excelReader.GetValue(FirstCol + 51)) <> "" Then
                         myXml.WriteStartElement("af:OKEICode")
                         myXml.WriteString(excelReader.GetValue(FirstCol + 51))
                         myXml.WriteEndElement()

@@ -81,18 +81,22 @@ Public Class ExportTests
     Public Sub FirstFilledAssignmentFormIsWritten()
         Export("Формат", Headings(), Numbering(),
                Fact("1", 39, "10"),
-               Fact("2", 38, "", 39, "10", 40, "кг", 41, "166", 42, "Уголь"),
+               Fact("2", 38, "", 39, "10", 40, "#12", 41, "166", 42, "Уголь"),
                Fact("3", 38, "", 39, "10", 41, "166"),
-               Fact("4", 38, "", 44, "50", 46, "744", 47, "true"),
-               Fact("5", 38, "", 49, "2", 50, "усл", 53, "Уход"),
-               Fact("6", 38, ""))
+               Fact("4", 38, "", 44, "#50", 46, "#744", 47, "true"),
+               Fact("5", 38, "", 49, "#2", 50, "усл", 53, "Уход"),
+               Fact("6", 38, "", 44, "#7", 45, "#12", 47, "false"),
+               Fact("7", 38, "", 49, "#3", 51, "#796"),
+               Fact("8", 38, ""))
 
         Dim forms = Facts().Select(Function(f) String.Join(" ", f.Element(Af + "assignment_info").Descendants().Select(Function(e) e.Name.LocalName & If(e.HasElements, "", "=" & e.Value))))
         Assert.Equal({"monetary_form amount=1500.50",
-                      "natural_form amount=10 measuryCode=кг content=Уголь",
+                      "natural_form amount=10 measuryCode=12 content=Уголь",
                       "natural_form amount=10 OKEICode=166",
                       "exemptionForm amount=50 OKEICode=744 monetization=true",
                       "serviceForm amount=2 measuryCode=усл comment=Уход",
+                      "exemptionForm amount=7 measuryCode=12 monetization=false",
+                      "serviceForm amount=3 OKEICode=796",
                       ""}, forms)
     End Sub
 
