@@ -465,8 +465,8 @@ Public Class frmMain
         ' A type code outside 1 to 8 falls outside arrPassport. The callers only pass codes 1 to
         ' 8.
         myXml.WriteStartElement(arrPassport(excelReader.GetValue(FirstCol + 12) - 1))
-        ' Types 3, 4 and 7 use a 2-character series and a 7-character number. All other types use
-        ' 4 and 6.
+        ' Types 3, 4 and 7 use a 2-character series and a 7-character number. The others use a
+        ' 6-character number and a 4-character series, but type 5 writes its series whole.
         Select Case excelReader.GetValue(FirstCol + 12)
             Case "3", "4", "7"
                 myXml.WriteStartElement("smev:Series")
@@ -478,7 +478,7 @@ Public Class frmMain
 
             Case Else
                 myXml.WriteStartElement("smev:Series")
-                myXml.WriteString(str4Normal(excelReader.GetValue(FirstCol + 13), 4))
+                If CStr(excelReader.GetValue(FirstCol + 12)) = "5" Then myXml.WriteString(excelReader.GetValue(FirstCol + 13)) Else myXml.WriteString(str4Normal(excelReader.GetValue(FirstCol + 13), 4))
                 myXml.WriteEndElement()
                 myXml.WriteStartElement("smev:Number")
                 myXml.WriteString(str4Normal(excelReader.GetValue(FirstCol + 14), 6))
@@ -512,7 +512,7 @@ Public Class frmMain
 
             Case Else
                 myXml.WriteStartElement("smev:Series")
-                myXml.WriteString(str4Normal(excelReader.GetValue(FirstCol + 27), 4))
+                If CStr(excelReader.GetValue(FirstCol + 26)) = "5" Then myXml.WriteString(excelReader.GetValue(FirstCol + 27)) Else myXml.WriteString(str4Normal(excelReader.GetValue(FirstCol + 27), 4))
                 myXml.WriteEndElement()
                 myXml.WriteStartElement("smev:Number")
                 myXml.WriteString(str4Normal(excelReader.GetValue(FirstCol + 28), 6))

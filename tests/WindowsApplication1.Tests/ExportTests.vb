@@ -65,16 +65,16 @@ Public Class ExportTests
         Export("Формат", Headings(), Numbering(),
                Fact("1", 12, "4", 13, "АБ"), Fact("2", 12, "4", 13, "12"),
                Fact("3", 12, "3", 13, "82"), Fact("4", 12, "7", 13, "АБ"),
-               Fact("5", 12, "5", 13, "I-МЮ"), Fact("6", 12, "5", 13, "45"),
+               Fact("5", 12, "5", 13, "IV-МЮ"), Fact("6", 12, "5", 13, "45"),
                Fact("7", 12, "8"), Fact("8", 12, "9"), Fact("9", 16, "ОВД №5"), Fact("10", 16, "ОВД (район)"),
                Fact("11", 26, "4", 27, "12"), Fact("12", 26, "7", 27, "12"), Fact("13", 30, "ЗАГС/1"))
 
         Dim found = Facts()
-        Assert.Equal({"MilitaryPassport АБ/0123456", "none", "ResidencePermitRF 82/0123456", "none", "BirthCertificate I-МЮ/123456", "none",
+        Assert.Equal({"MilitaryPassport АБ/0123456", "none", "ResidencePermitRF 82/0123456", "none", "BirthCertificate IV-МЮ/123456", "none",
                       "OtherDocument 4501/123456", "none", "none", "none"},
                      found.Take(10).Select(Function(f) DocumentOf(f.Element(Af + "MSZ_receiver"))))
-        Assert.Equal({"none", "RefugeeCertificate 12/0654321", "none"},
-                     found.Skip(10).Select(Function(f) DocumentOf(f.Element(Af + "reason_persons").Element(Prsn + "prsnInfo"))))
+        Assert.Equal({"BirthCertificate IV-АБ/654321", "none", "RefugeeCertificate 12/0654321", "none"},
+                     found.Skip(9).Select(Function(f) DocumentOf(f.Element(Af + "reason_persons").Element(Prsn + "prsnInfo"))))
     End Sub
 
     <Fact>
