@@ -23,10 +23,15 @@ Module Helpers
         SaveXlsx(path, sheetName, rows)
         Using form As New frmMain()
             CallHidden(form, "OnLoad", EventArgs.Empty)
-            form.Controls("txtCodeOrg").Text = "77"
-            form.Controls("txtPackage").Text = "5"
-            Return ClosingMessages(Sub() CallHidden(form, "Export2XML", path))
+            Return ExportFile(form, path)
         End Using
+    End Function
+
+    ''' <summary>Runs the loaded form's export on the file at path, as Export does.</summary>
+    Function ExportFile(ByVal form As frmMain, ByVal path As String) As List(Of String)
+        form.Controls("txtCodeOrg").Text = "77"
+        form.Controls("txtPackage").Text = "5"
+        Return ClosingMessages(Sub() CallHidden(form, "Export2XML", path))
     End Function
 
     ''' <summary>

@@ -113,14 +113,16 @@ Public Class frmMain
         Dim hasHeaders As Boolean
 
         '1. Reading Excel file
-        If filePath.EndsWith(".xls") Then
-            ' EndsWith is case-sensitive. Any path not ending in exactly ".xls" or ".xlsx" reaches
-            ' End, which stops the whole application.
+        If filePath.EndsWith(".xls", StringComparison.OrdinalIgnoreCase) Then
+            ' The extension is matched in any case. Any other file is closed again and refused with
+            ' a message.
             excelReader = ExcelReaderFactory.CreateBinaryReader(myFile1)
-        ElseIf filePath.EndsWith(".xlsx") Then
+        ElseIf filePath.EndsWith(".xlsx", StringComparison.OrdinalIgnoreCase) Then
             excelReader = ExcelReaderFactory.CreateOpenXmlReader(myFile1)
         Else
-            End
+            myFile1.Close()
+            MsgBox("Файл не является книгой Excel (*.xls, *.xlsx)", vbExclamation)
+            Exit Sub
         End If
         ' Name is checked against the first sheet only, and the export stops if it differs. Both
         ' the row count and the data come from that sheet.

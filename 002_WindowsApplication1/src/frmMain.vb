@@ -128,14 +128,16 @@ Public Class frmMain
 
         Dim i As Integer = 1
 
-        ' The extension test is case-sensitive. Any other ending, including ".XLS", reaches End
-        ' and terminates the whole application.
-        If filePath.EndsWith(".xls") Then
+        ' The extension is matched in any case. Any other file is closed again and refused with a
+        ' message.
+        If filePath.EndsWith(".xls", StringComparison.OrdinalIgnoreCase) Then
             excelReader = Excel.ExcelReaderFactory.CreateBinaryReader(stream)
-        ElseIf filePath.EndsWith(".xlsx") Then
+        ElseIf filePath.EndsWith(".xlsx", StringComparison.OrdinalIgnoreCase) Then
             excelReader = Excel.ExcelReaderFactory.CreateOpenXmlReader(stream)
         Else
-            End
+            stream.Close()
+            MsgBox("Файл не является книгой Excel (*.xls, *.xlsx)", vbExclamation)
+            Exit Sub
         End If
 
         ' Only the first sheet is checked. It must be named exactly as in sheetName, or nothing is
