@@ -139,6 +139,19 @@ Public Class frmMain
         Dim arrOKTMO(), arrFinance(), arrKMSZ(), arrNPA() As String
 
         ReDim arrKMSZ(-1), arrFinance(-1), arrOKTMO(-1), arrNPA(-1)
+        ' The counters and tables are reset before reading, so each export starts again from CODE 1
+        ' and new GUIDs, even after one that failed midway.
+        cRALMERIX = 0
+        cKMSZ = 0
+        cFinance = 0
+        cOKTMO = 0
+        cNPA = 0
+        tblRALMERIX.Clear()
+        tblKMSZ.Clear()
+        tblFINANCE.Clear()
+        tblOKTMO.Clear()
+        tblNPA.Clear()
+        tblKMSZs.Clear()
         Do
             excelReader.Read()
             strLine = ""
@@ -220,79 +233,67 @@ Public Class frmMain
         Dim myXML As New XmlTextWriter(CurDir() & "\XML\" & XMLFile, System.Text.Encoding.GetEncoding("UTF-8"))
         ' The file name depends only on the organisation code and package number, so re-exporting
         ' with the same values overwrites the earlier XML.
-        myXML.WriteStartDocument()                          ' Начало XML
-        myXML.Formatting = Formatting.Indented              'Формат отображения xml файла'
-        myXML.Indentation = 2                               'Отступ'
-        '4.2 Заполняем XML'
-        AddPackage(myXML, excelReader)
+        Try
+            myXML.WriteStartDocument()                          ' Начало XML
+            myXML.Formatting = Formatting.Indented              'Формат отображения xml файла'
+            myXML.Indentation = 2                               'Отступ'
+            '4.2 Заполняем XML'
+            AddPackage(myXML, excelReader)
 
-        ' Elements stay open across calls, so the call order below must stay the same. AddRALMERIX
-        ' opens localMSZ and classificationKMSZ. AddFinance closes classificationKMSZ. AddNPA
-        ' leaves reasons open until the WriteEndElement after it. AddKBK closes localMSZ.
-        Dim fileName As String
-        Dim foundRows() As DataRow
-        ' Measures are numbered 1 to cRALMERIX in the CODE column, so each number finds exactly one
-        ' RALMERIX row and its child rows by CODELMSZ. The columns hold strings, so the filters
-        ' compare text.
-        For i As Integer = 1 To cRALMERIX
-            '4.2.2 Данные для одной строки 4.2.2
-            fileName = tblRALMERIX.Columns(1).ColumnName
-            For j = 0 To tblRALMERIX.Columns.Count - 1
-                fileName = fileName & "; " & tblRALMERIX.Rows(i - 1)(j)
+            ' Elements stay open across calls, so the call order below must stay the same. AddRALMERIX
+            ' opens localMSZ and classificationKMSZ. AddFinance closes classificationKMSZ. AddNPA
+            ' leaves reasons open until the WriteEndElement after it. AddKBK closes localMSZ.
+            Dim fileName As String
+            Dim foundRows() As DataRow
+            ' Measures are numbered 1 to cRALMERIX in the CODE column, so each number finds exactly one
+            ' RALMERIX row and its child rows by CODELMSZ. The columns hold strings, so the filters
+            ' compare text.
+            For i As Integer = 1 To cRALMERIX
+                '4.2.2 Данные для одной строки 4.2.2
+                fileName = tblRALMERIX.Columns(1).ColumnName
+                For j = 0 To tblRALMERIX.Columns.Count - 1
+                    fileName = fileName & "; " & tblRALMERIX.Rows(i - 1)(j)
+                Next
+                Debug.Print(fileName)
+                '4.2.3 Элемент пакета  4.2.3'
+                Dim strSearch As String = "CODE = '" & i & "'"
+                foundRows = tblRALMERIX.Select(strSearch)
+                AddRALMERIX(myXML, foundRows(0))
+                '4.2.6. Дополнительные категории МСЗ'
+                strSearch = "CODELMSZ = '" & i & "'"
+                foundRows = tblKMSZ.Select(strSearch)
+                AddKMSZ(myXML, foundRows)
+
+                '4.2.7. Столбец Источники финансирования'
+                strSearch = "CODELMSZ = '" & i & "'"
+                foundRows = tblFINANCE.Select(strSearch)
+                AddFinance(myXML, foundRows)
+
+                '4.2.8 Таблица ОКТМО' 
+                strSearch = "CODELMSZ = '" & i & "'"
+                foundRows = tblOKTMO.Select(strSearch)
+                AddOKTMO(myXML, foundRows)
+
+                '4.2.9 Таблица оснований'
+                strSearch = "CODELMSZ = '" & i & "'"
+                foundRows = tblNPA.Select(strSearch)
+                AddNPA(myXML, foundRows)
+                myXML.WriteEndElement()                         'Конец nslmsz:reasons'
+                'End RALMERIX
+                strSearch = "CODE = '" & i & "'"
+                foundRows = tblRALMERIX.Select(strSearch)
+                AddKBK(myXML, foundRows(0))
             Next
-            Debug.Print(fileName)
-            '4.2.3 Элемент пакета  4.2.3'
-            Dim strSearch As String = "CODE = '" & i & "'"
-            foundRows = tblRALMERIX.Select(strSearch)
-            AddRALMERIX(myXML, foundRows(0))
-            '4.2.6. Дополнительные категории МСЗ'
-            strSearch = "CODELMSZ = '" & i & "'"
-            foundRows = tblKMSZ.Select(strSearch)
-            AddKMSZ(myXML, foundRows)
-
-            '4.2.7. Столбец Источники финансирования'
-            strSearch = "CODELMSZ = '" & i & "'"
-            foundRows = tblFINANCE.Select(strSearch)
-            AddFinance(myXML, foundRows)
-
-            '4.2.8 Таблица ОКТМО' 
-            strSearch = "CODELMSZ = '" & i & "'"
-            foundRows = tblOKTMO.Select(strSearch)
-            AddOKTMO(myXML, foundRows)
-
-            '4.2.9 Таблица оснований'
-            strSearch = "CODELMSZ = '" & i & "'"
-            foundRows = tblNPA.Select(strSearch)
-            AddNPA(myXML, foundRows)
-            myXML.WriteEndElement()                         'Конец nslmsz:reasons'
-            'End RALMERIX
-            strSearch = "CODE = '" & i & "'"
-            foundRows = tblRALMERIX.Select(strSearch)
-            AddKBK(myXML, foundRows(0))
-        Next
-        '4.3 Конец 4.3'
-        myXML.WriteEndElement()
-        myXML.WriteEndElement()
-        ' The CSV lists are built from the tables, so they must be written before the tables are
-        ' cleared below. The counters and tables are reset so the next export starts again from
-        ' CODE 1 and new GUIDs.
-        Call Export_CSV()
-        '5.Clear
-        cRALMERIX = 0
-        cKMSZ = 0
-        cFinance = 0
-        cOKTMO = 0
-        cNPA = 0
-        tblRALMERIX.Clear()
-        tblKMSZ.Clear()
-        tblFINANCE.Clear()
-        tblOKTMO.Clear()
-        tblNPA.Clear()
-        tblKMSZs.Clear()
-
-        ' The XML file is completed only here, after the CSV files are written.
-        myXML.Flush()
-        myXML.Close()
+            '4.3 Конец 4.3'
+            myXML.WriteEndElement()
+            myXML.WriteEndElement()
+            Call Export_CSV()
+        Finally
+            ' The XML file is completed only here, after the CSV files are written, and is closed
+            ' even when writing it or them fails, so that the next export can replace it.
+            myXML.Flush()
+            myXML.Close()
+        End Try
 
     End Sub
 
@@ -592,38 +593,45 @@ Public Class frmMain
         ' Both lists use code page 1251 and semicolons, and are overwritten on each export. Their
         ' names depend only on the organisation code.
         Dim file1 As New System.IO.StreamWriter(CurDir() & "\XML\" & str4Normal(txtCodeOrg.Text, 4) & "_GUID_RALMERIX.csv", False, System.Text.Encoding.GetEncoding(1251))
-        Dim file2 As New System.IO.StreamWriter(CurDir() & "\XML\" & str4Normal(txtCodeOrg.Text, 4) & "_GUID_KMSZ.csv", False, System.Text.Encoding.GetEncoding(1251))
-        Dim fileName, strRow As String
-        fileName = tblRALMERIX.Columns(0).ColumnName
-        For j = 1 To tblRALMERIX.Columns.Count - 1
-            fileName = fileName & ";" & tblRALMERIX.Columns(j).ColumnName
-        Next
-        file1.WriteLine(fileName)
-        ' One header line of column names, then one line per row in table order.
-        For Each dRow As DataRow In tblRALMERIX.Rows
-            strRow = dRow(0)
+        Dim file2 As System.IO.StreamWriter = Nothing
+        Try
+            file2 = New System.IO.StreamWriter(CurDir() & "\XML\" & str4Normal(txtCodeOrg.Text, 4) & "_GUID_KMSZ.csv", False, System.Text.Encoding.GetEncoding(1251))
+            Dim fileName, strRow As String
+            fileName = tblRALMERIX.Columns(0).ColumnName
             For j = 1 To tblRALMERIX.Columns.Count - 1
                 fileName = fileName & ";" & tblRALMERIX.Columns(j).ColumnName
-                strRow = strRow & ";" & dRow(j)
             Next
-            file1.WriteLine(strRow)
-        Next
-        file1.Close()
+            file1.WriteLine(fileName)
+            ' One header line of column names, then one line per row in table order.
+            For Each dRow As DataRow In tblRALMERIX.Rows
+                strRow = dRow(0)
+                For j = 1 To tblRALMERIX.Columns.Count - 1
+                    fileName = fileName & ";" & tblRALMERIX.Columns(j).ColumnName
+                    strRow = strRow & ";" & dRow(j)
+                Next
+                file1.WriteLine(strRow)
+            Next
+            file1.Close()
 
-        fileName = tblKMSZs.Columns(0).ColumnName
-        For j = 1 To tblKMSZs.Columns.Count - 1
-            fileName = fileName & ";" & tblKMSZs.Columns(j).ColumnName
-        Next
-        file2.WriteLine(fileName)
-        For Each dRow As DataRow In tblKMSZs.Rows
-            strRow = dRow(0)
+            fileName = tblKMSZs.Columns(0).ColumnName
             For j = 1 To tblKMSZs.Columns.Count - 1
                 fileName = fileName & ";" & tblKMSZs.Columns(j).ColumnName
-                strRow = strRow & ";" & dRow(j)
             Next
-            file2.WriteLine(strRow)
-        Next
-        file2.Close()
+            file2.WriteLine(fileName)
+            For Each dRow As DataRow In tblKMSZs.Rows
+                strRow = dRow(0)
+                For j = 1 To tblKMSZs.Columns.Count - 1
+                    fileName = fileName & ";" & tblKMSZs.Columns(j).ColumnName
+                    strRow = strRow & ";" & dRow(j)
+                Next
+                file2.WriteLine(strRow)
+            Next
+            file2.Close()
+        Finally
+            ' Both lists are closed even when opening or writing one of them fails.
+            file1.Close()
+            If file2 IsNot Nothing Then file2.Close()
+        End Try
     End Sub
 
 End Class

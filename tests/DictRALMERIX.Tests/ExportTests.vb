@@ -63,6 +63,22 @@ Public Class ExportTests
     End Sub
 
     <Fact>
+    Public Sub ExportAfterOneThatFailedMidwayWritesOnlyItsOwnMeasures()
+        Dim path As String = IO.Path.Combine(EnterNewFolder(), "book.xlsx")
+        SaveXlsx(path, "Реестр МСЗ", {Numbering, Measure("Мера 1", "0101")})
+        IO.Directory.CreateDirectory(CurDir() & "/XML")
+        Using form As New frmMain()
+            CallHidden(form, "OnLoad", EventArgs.Empty)
+            Using IO.File.Open(CurDir() & "/XML/0077_GUID_KMSZ.csv", IO.FileMode.Create, IO.FileAccess.Write, IO.FileShare.None)
+                Assert.ThrowsAny(Of Exception)(Function() ExportFile(form, path))
+            End Using
+            Assert.Empty(ExportFile(form, path))
+        End Using
+        Assert.Equal({"1"}, Measures().Select(Function(m) m.Element(Nslmsz + "code").Value))
+        Assert.Equal(2, IO.File.ReadAllLines(CurDir() & "/XML/0077_GUID_RALMERIX.csv").Length)
+    End Sub
+
+    <Fact>
     Public Sub ExportStopsWithMessageOnOtherSheetNameOrMissingNumberingRow()
         Assert.Equal({"Первый листом не найден с именем ""Реестр МСЗ"""}, Export("Лист1", Numbering, Measure("Мера 1", "0101")))
         Assert.False(IO.Directory.Exists(CurDir() & "/XML"))
