@@ -127,6 +127,7 @@ Public Class frmMain
         ' Name is checked against the first sheet only, and the export stops if it differs. Both
         ' the row count and the data come from that sheet.
         If excelReader.Name <> sheetName Then
+            excelReader.Close()
             MsgBox("Первый листом не найден с именем """ & sheetName & """", vbExclamation)
             Exit Sub
         End If

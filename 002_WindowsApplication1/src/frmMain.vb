@@ -143,6 +143,7 @@ Public Class frmMain
         ' Only the first sheet is checked. It must be named exactly as in sheetName, or nothing is
         ' exported.
         If excelReader.Name <> sheetName Then
+            excelReader.Close()
             MsgBox("Первый листом не найден с именем """ & sheetName & """", vbExclamation)
             Exit Sub
         End If
