@@ -17,7 +17,7 @@ Module mdlFunction
     End Sub
 
     Private Function blnRegExp(ByVal str As String, ByVal strRegExp As String) As Boolean
-        Dim objRegExp As New System.Text.RegularExpressions.Regex("^" & strRegExp & "$")
+        Dim objRegExp As New System.Text.RegularExpressions.Regex("^(?:" & strRegExp & ")$")
         blnRegExp = objRegExp.IsMatch(str).ToString()
     End Function
 

@@ -23,8 +23,9 @@ Module mdlFunction
             str = ""
         End If
         Dim Result As Boolean = False
-        ' Anchors make the pattern test the whole string, not a substring.
-        Dim rgx As Regex = New Regex("^" & strRegExp & "$")
+        ' Anchors make the pattern test the whole string, not a substring, even one with
+        ' alternatives.
+        Dim rgx As Regex = New Regex("^(?:" & strRegExp & ")$")
         Result = rgx.IsMatch(str).ToString()
         Return Result
     End Function
@@ -48,7 +49,7 @@ Module mdlFunction
     End Function
     Function ReplaceStr(ByVal strText As String)
         'Gets pattern and replacement.
-        Dim strPattern As String = "(.*)[Д|О](.*)"
+        Dim strPattern As String = "(.*)[ДО](.*)"
         ' Greedy (.*) means only the last matching letter on each line is removed.
         Dim strReplace As String = "${1}${2}"
         'Replaces the substrings of strText that match strPattern
