@@ -244,18 +244,18 @@ Public Class frmMain
             ' Elements stay open across calls, so the call order below must stay the same. AddRALMERIX
             ' opens localMSZ and classificationKMSZ. AddFinance closes classificationKMSZ. AddNPA
             ' leaves reasons open until the WriteEndElement after it. AddKBK closes localMSZ.
-            Dim fileName As String
+            Dim strRow As String
             Dim foundRows() As DataRow
             ' Measures are numbered 1 to cRALMERIX in the CODE column, so each number finds exactly one
             ' RALMERIX row and its child rows by CODELMSZ. The columns hold strings, so the filters
             ' compare text.
             For i As Integer = 1 To cRALMERIX
                 '4.2.2 Данные для одной строки 4.2.2
-                fileName = tblRALMERIX.Columns(1).ColumnName
+                strRow = tblRALMERIX.Columns(1).ColumnName
                 For j = 0 To tblRALMERIX.Columns.Count - 1
-                    fileName = fileName & "; " & tblRALMERIX.Rows(i - 1)(j)
+                    strRow = strRow & "; " & tblRALMERIX.Rows(i - 1)(j)
                 Next
-                Debug.Print(fileName)
+                Debug.Print(strRow)
                 '4.2.3 Элемент пакета  4.2.3'
                 Dim strSearch As String = "CODE = '" & i & "'"
                 foundRows = tblRALMERIX.Select(strSearch)
@@ -597,32 +597,30 @@ Public Class frmMain
         Dim file2 As System.IO.StreamWriter = Nothing
         Try
             file2 = New System.IO.StreamWriter(CurDir() & "\XML\" & str4Normal(txtCodeOrg.Text, 4) & "_GUID_KMSZ.csv", False, System.Text.Encoding.GetEncoding(1251))
-            Dim fileName, strRow As String
-            fileName = tblRALMERIX.Columns(0).ColumnName
+            Dim strHeader, strRow As String
+            strHeader = tblRALMERIX.Columns(0).ColumnName
             For j = 1 To tblRALMERIX.Columns.Count - 1
-                fileName = fileName & ";" & tblRALMERIX.Columns(j).ColumnName
+                strHeader = strHeader & ";" & tblRALMERIX.Columns(j).ColumnName
             Next
-            file1.WriteLine(fileName)
+            file1.WriteLine(strHeader)
             ' One header line of column names, then one line per row in table order.
             For Each dRow As DataRow In tblRALMERIX.Rows
                 strRow = dRow(0)
                 For j = 1 To tblRALMERIX.Columns.Count - 1
-                    fileName = fileName & ";" & tblRALMERIX.Columns(j).ColumnName
                     strRow = strRow & ";" & dRow(j)
                 Next
                 file1.WriteLine(strRow)
             Next
             file1.Close()
 
-            fileName = tblKMSZs.Columns(0).ColumnName
+            strHeader = tblKMSZs.Columns(0).ColumnName
             For j = 1 To tblKMSZs.Columns.Count - 1
-                fileName = fileName & ";" & tblKMSZs.Columns(j).ColumnName
+                strHeader = strHeader & ";" & tblKMSZs.Columns(j).ColumnName
             Next
-            file2.WriteLine(fileName)
+            file2.WriteLine(strHeader)
             For Each dRow As DataRow In tblKMSZs.Rows
                 strRow = dRow(0)
                 For j = 1 To tblKMSZs.Columns.Count - 1
-                    fileName = fileName & ";" & tblKMSZs.Columns(j).ColumnName
                     strRow = strRow & ";" & dRow(j)
                 Next
                 file2.WriteLine(strRow)
