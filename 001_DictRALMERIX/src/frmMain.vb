@@ -468,42 +468,42 @@ Public Class frmMain
         myXML.WriteStartElement("pac:elements")                         'Список элементов
     End Sub
     'Элемент'
-    Private Sub AddRALMERIX(ByVal myXML As XmlTextWriter, ByVal foundRows As DataRow)
+    Private Sub AddRALMERIX(ByVal myXML As XmlTextWriter, ByVal foundRow As DataRow)
         myXML.WriteStartElement("pac:localMSZ")                                     'Начало элемента Собравшийся пакет'
         myXML.WriteStartElement("nslmsz:ID")                     ' Уникальный номер реестровой записи локальной МСЗ в МИС'
         ' With FirstCol = -1, ID is the row Guid and code is the sequence number from CODE.
-        myXML.WriteString(foundRows(FirstCol + 1))
+        myXML.WriteString(foundRow(FirstCol + 1))
         myXML.WriteEndElement()                                                         'Конец nslmsz:ID
         myXML.WriteStartElement("nslmsz:code")                                      ' Код МСЗ'
-        myXML.WriteString(foundRows(FirstCol + 2))
+        myXML.WriteString(foundRow(FirstCol + 2))
         myXML.WriteEndElement()                                                         'Конец nslmsz:code
         myXML.WriteStartElement("nslmsz:title")                                     ' Название МСЗ'
-        myXML.WriteString(foundRows(FirstCol + 3))
+        myXML.WriteString(foundRow(FirstCol + 3))
         myXML.WriteEndElement()                                                         'Конец nslmsz:title
 
         myXML.WriteStartElement("nslmsz:dateEnact")                                 ' Действует с'
-        myXML.WriteString(Date4Str(foundRows(FirstCol + 4)))
+        myXML.WriteString(Date4Str(foundRow(FirstCol + 4)))
         myXML.WriteEndElement()                                                         'Конец nslmsz:dateEnact
         ' XMLWriteElement is used for dateExpiration, while the other elements here are written
         ' directly.
-        XMLWriteElement(myXML, "nslmsz:dateExpiration", Date4Str(foundRows(FirstCol + 5)))  ' Действует по'
+        XMLWriteElement(myXML, "nslmsz:dateExpiration", Date4Str(foundRow(FirstCol + 5)))  ' Действует по'
 
         myXML.WriteStartElement("nslmsz:periodicityCode")                           ' Код периодичности'
-        myXML.WriteString(str4Normal(foundRows(FirstCol + 6), 2))
+        myXML.WriteString(str4Normal(foundRow(FirstCol + 6), 2))
         myXML.WriteEndElement()                                                         'Конец nslmsz:periodicityCode
 
         myXML.WriteStartElement("nslmsz:classificationKMSZ")                        ' Классификация локальной МЗС '
         myXML.WriteStartElement("nslmsz:codePartKMSZ")                              ' Код прикладной части ККМСЗ'
-        myXML.WriteString(str4Normal(foundRows(FirstCol + 7), 6))
+        myXML.WriteString(str4Normal(foundRow(FirstCol + 7), 6))
         myXML.WriteEndElement()                                                         'Конец nslmsz:codePartKMSZ
         myXML.WriteStartElement("nslmsz:codeMSZ")                                   ' Код МЗС'
-        myXML.WriteString(str4Normal(foundRows(FirstCol + 8), 4))
+        myXML.WriteString(str4Normal(foundRow(FirstCol + 8), 4))
         myXML.WriteEndElement()                                                         'Конец nslmsz:codeMSZ
         myXML.WriteStartElement("nslmsz:codeProvisionForm")                         ' Код формы предоставления '
-        myXML.WriteString(str4Normal(foundRows(FirstCol + 9), 2))
+        myXML.WriteString(str4Normal(foundRow(FirstCol + 9), 2))
         myXML.WriteEndElement()                                                         'Конец nslmsz:codeProvisionForm
         myXML.WriteStartElement("nslmsz:codeLevelNPA")                              ' Код уровня НПА '
-        myXML.WriteString(str4Normal(foundRows(FirstCol + 10), 2))
+        myXML.WriteString(str4Normal(foundRow(FirstCol + 10), 2))
         myXML.WriteEndElement()                                                         'Конец nslmsz:codeLevelNPA
 
     End Sub
@@ -577,9 +577,9 @@ Public Class frmMain
         Next
     End Sub
     'Конец элемента'
-    Private Sub AddKBK(ByVal myXML As XmlTextWriter, ByVal foundRows As DataRow)
+    Private Sub AddKBK(ByVal myXML As XmlTextWriter, ByVal foundRow As DataRow)
         myXML.WriteStartElement("nslmsz:KBKCode")
-        myXML.WriteString(str4Normal(foundRows(FirstCol + 11), 20))
+        myXML.WriteString(str4Normal(foundRow(FirstCol + 11), 20))
         myXML.WriteEndElement()
         myXML.WriteStartElement("pac:lastChanging")
         ' T is not a format specifier, so it is written literally between date and time. The time
