@@ -118,7 +118,6 @@ Public Class frmMain
         Dim excelReader As Excel.IExcelDataReader
         Dim strAgreeNumRow As Integer
         Dim strEndDateRow As Integer
-        Dim blnNext As Boolean
 
         'создаем поток
         Dim stream As FileStream = File.Open(filePath, FileMode.Open, FileAccess.Read)
@@ -155,7 +154,6 @@ Public Class frmMain
         ' marker is found.
         rowCount = excelReader.AsDataSet.Tables(0).Rows.Count
         Dim myData As String = ""
-        Dim myStream As New System.IO.MemoryStream()
         If System.IO.Directory.Exists(CurDir() & "\XML") = False Then
             MkDir(CurDir() & "\XML")
         End If
@@ -203,7 +201,6 @@ Public Class frmMain
             ' The template's numbering row holds 1 to 20 in its first twenty cells, so joined they
             ' give this exact string. Data starts on the row after it.
             If myData = "1234567891011121314151617181920" Then
-                blnNext = True
                 strAgreeNumRow = i + 1
             ElseIf Not (IsNumeric(excelReader.GetValue(0))) And strAgreeNumRow > 0 Then
                 strEndDateRow = i - 1
