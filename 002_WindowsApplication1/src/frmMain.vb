@@ -116,8 +116,8 @@ Public Class frmMain
     Private Sub Export2XML(ByVal filePath As String)
 
         Dim excelReader As Excel.IExcelDataReader
-        Dim strAgreeNumRow As Integer
-        Dim strEndDateRow As Integer
+        Dim firstDataRow As Integer
+        Dim lastDataRow As Integer
 
         'создаем поток
         Dim stream As FileStream = File.Open(filePath, FileMode.Open, FileAccess.Read)
@@ -201,13 +201,13 @@ Public Class frmMain
             ' The template's numbering row holds 1 to 20 in its first twenty cells, so joined they
             ' give this exact string. Data starts on the row after it.
             If myData = "1234567891011121314151617181920" Then
-                strAgreeNumRow = i + 1
-            ElseIf Not (IsNumeric(excelReader.GetValue(0))) And strAgreeNumRow > 0 Then
-                strEndDateRow = i - 1
+                firstDataRow = i + 1
+            ElseIf Not (IsNumeric(excelReader.GetValue(0))) And firstDataRow > 0 Then
+                lastDataRow = i - 1
             End If
 
             'Условие выгрузки 
-            If strAgreeNumRow > 0 And i >= strAgreeNumRow And i <= rowCount And (i <= strEndDateRow Or strEndDateRow = 0) Then
+            If firstDataRow > 0 And i >= firstDataRow And i <= rowCount And (i <= lastDataRow Or lastDataRow = 0) Then
                 myXml.WriteStartElement("pac:fact")
 
                 myXml.WriteStartElement("af:ID")
@@ -447,7 +447,7 @@ Public Class frmMain
 
             i = i + 1
 
-        Loop Until Len(myData) = 0 And strAgreeNumRow <> 0 Or i > rowCount Or strEndDateRow <> 0
+        Loop Until Len(myData) = 0 And firstDataRow <> 0 Or i > rowCount Or lastDataRow <> 0
 
         excelReader.Close()
 
