@@ -18,7 +18,7 @@ Module mdlFunction
 
     Private Function blnRegExp(ByVal str As String, ByVal strRegExp As String) As Boolean
         Dim objRegExp As New System.Text.RegularExpressions.Regex("^(?:" & strRegExp & ")$")
-        blnRegExp = objRegExp.IsMatch(str).ToString()
+        blnRegExp = objRegExp.IsMatch(str)
     End Function
 
    

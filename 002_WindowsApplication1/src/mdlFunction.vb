@@ -26,7 +26,7 @@ Module mdlFunction
         ' Anchors make the pattern test the whole string, not a substring, even one with
         ' alternatives.
         Dim rgx As Regex = New Regex("^(?:" & strRegExp & ")$")
-        Result = rgx.IsMatch(str).ToString()
+        Result = rgx.IsMatch(str)
         Return Result
     End Function
     Function str4Normal(ByVal str As String, ByVal Lng As Integer) As String
